@@ -46,8 +46,8 @@ Public Class Dmm
 		If Not Armed OrElse Not TriggeredAt.HasValue Then Return
 		Dim due As Integer = SampleCount
 		If TriggerDelay > 0 Then due = Math.Min(SampleCount, Int((DateTime.Now - TriggeredAt.Value).TotalSeconds / TriggerDelay))
-		Dim volts() As String = If(Environment.GetEnvironmentVariable("DMM_VOLTS"), "0").Split(","c)
 		Do While Taken < due
+			Dim volts() As String = If(Environment.GetEnvironmentVariable("DMM_VOLTS"), "0").Split(","c)
 			Memory.Add(CSng(Val(volts(Taken Mod volts.Length))))
 			Taken += 1
 		Loop

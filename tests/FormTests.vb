@@ -26,8 +26,9 @@ Public Class FormTests
 				Sub()
 					For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
 						If box Is form Then Continue For
-						Dim text = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-						shown = box.Text & ": " & text.GetValue(box)
+						' Mono's message box draws its text, which it keeps in the field msgbox_text.
+						Dim field = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+						shown = box.Text & ": " & field.GetValue(box)
 						box.Close()
 					Next
 				End Sub
@@ -76,52 +77,54 @@ Public Class FormTests
 		End Using
 	End Sub
 
-	<Fact>
-	Public Sub ReadsOverGpibThenReopensOnTheNewIOType()
-		Environment.SetEnvironmentVariable("DMM_VOLTS", "1.5,-2.25,3")
+	''' <summary>
+	''' Runs a test on a shown form with one of the multimeter's settings in the environment.
+	''' </summary>
+	Private Shared Sub WithSetting(ByVal name As String, ByVal value As String, ByVal test As Action(Of Form))
+		Environment.SetEnvironmentVariable(name, value)
 		Try
 			Using form = ShownForm()
+				test(form)
+			End Using
+		Finally
+			Environment.SetEnvironmentVariable(name, Nothing)
+		End Try
+	End Sub
+
+	<Fact>
+	Public Sub ReadsOverGpibThenReopensOnTheNewIOType()
+		WithSetting("DMM_VOLTS", "1.5,-2.25,3",
+			Sub(form)
 				Assert.Null(GetReadings(form))
 				Assert.Equal(ReadingList("1.5", "-2.25", "3"), Listed(form))
 
 				CType(Find(form, "LANType"), RadioButton).PerformClick()
 				CType(Find(form, "lanaddr"), TextBox).Text = "TCPIP0::otherhost"
 				Assert.Equal(Caption & ": Unable to Open port; check address", GetReadings(form))
-			End Using
-		Finally
-			Environment.SetEnvironmentVariable("DMM_VOLTS", Nothing)
-		End Try
+			End Sub)
 	End Sub
 
 	<Fact>
 	Public Sub ReadsOverLan()
-		Environment.SetEnvironmentVariable("DMM_VOLTS", "0.5,-7")
-		Try
-			Using form = ShownForm()
+		WithSetting("DMM_VOLTS", "0.5,-7",
+			Sub(form)
 				CType(Find(form, "LANType"), RadioButton).PerformClick()
 				CType(Find(form, "lanaddr"), TextBox).Text = "TCPIP0::localhost"
 				Assert.Null(GetReadings(form))
 				Assert.Equal(ReadingList("0.5", "-7"), Listed(form))
-			End Using
-		Finally
-			Environment.SetEnvironmentVariable("DMM_VOLTS", Nothing)
-		End Try
+			End Sub)
 	End Sub
 
 	<Fact>
 	Public Sub RefusesAnotherModelOverUsb()
-		Environment.SetEnvironmentVariable("DMM_MODEL", "34401A")
-		Try
-			Using form = ShownForm()
+		WithSetting("DMM_MODEL", "34401A",
+			Sub(form)
 				CType(Find(form, "USBType"), RadioButton).PerformClick()
 				Dim address = CType(Find(form, "usbaddr"), TextBox)
 				address.Text = "USB0::2391::2567::" & LCase(Dmm.SerialNumber)
 				Assert.Equal(Caption & ": Incorrect instrument addressed; use the correct address.", GetReadings(form))
 				Assert.Equal("USB0::2391::2567::<sn>", address.Text)
-			End Using
-		Finally
-			Environment.SetEnvironmentVariable("DMM_MODEL", Nothing)
-		End Try
+			End Sub)
 	End Sub
 
 	''' <summary>
