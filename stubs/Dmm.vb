@@ -31,6 +31,7 @@ Public Class Dmm
 		TriggerDelay = 0
 		SampleCount = 1
 		Armed = False
+		OpcPending = False
 		Memory.Clear()
 	End Sub
 
