@@ -130,13 +130,12 @@ Public Class VISAExample
 					errorStatus = visa32.viReadSTB(vi, opc)
 				Loop While (opc And 64) <> 64
 			Else
-				' *ESR? returns 1 only when the OPC bit alone is set. Any other event bit keeps
-				' the loop running. Reading *ESR? clears the register, so each pass sees only new
-				' events.
+				' The OPC bit is the 1 in *ESR?; other event bits may be set with it. Reading *ESR?
+				' clears the register, so each pass sees only new events.
 				Do
 					SendCmd("*ESR?")
 					opc = Val(GetData())
-				Loop While (opc <> 1)
+				Loop While (opc And 1) <> 1
 			End If
 			'
 			SendCmd("DATA:POINTs?")
@@ -182,7 +181,7 @@ Public Class VISAExample
 			'
 			If connected = True Then errorStatus = visa32.viClose(vi) ' Close previous connection
 			' Open up communications
-			errorStatus = visa32.viOpenDefaultRM(videfaultRM)
+			If videfaultRM = 0 Then errorStatus = visa32.viOpenDefaultRM(videfaultRM)
 			If GPIBType.Checked Then
 				' The GPIB and USB addresses are upper-cased, but the LAN address is used as
 				' typed.
@@ -234,6 +233,7 @@ Public Class VISAExample
 						lanaddr.Text = "TCPIP0::<IP>"
 						lanaddr.Refresh()
 					End If
+					errorStatus = visa32.viClose(vi)
 					connected = False
 					OpenPort = False
 					Exit Function
@@ -294,6 +294,7 @@ Public Class VISAExample
 		Dim errnum As Integer
         Dim ErrStr As String
         Dim icnt As Integer
+		Dim ErrMsg As String
 		Try
 			SendCmd("SYSTem:ERRor?")
 			ErrStr = GetData()
@@ -303,10 +304,10 @@ Public Class VISAExample
 			' empty.
 			Do While errnum <> 0
 				icnt = 1
-				msg = "Error in: " + msg + Chr(10)
-				msg = msg + "Error Number: " + Str(errnum) + Chr(10)
-				msg = msg + "Error Message: " + ErrStr
-				MsgBox(msg, MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "34410A, 34411A Example Program")
+				ErrMsg = "Error in: " + msg + Chr(10)
+				ErrMsg = ErrMsg + "Error Number: " + Str(errnum) + Chr(10)
+				ErrMsg = ErrMsg + "Error Message: " + ErrStr
+				MsgBox(ErrMsg, MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "34410A, 34411A Example Program")
 				SendCmd("SYSTem:ERRor?")
 				ErrStr = GetData()
 				errnum = Val(ErrStr)
